@@ -61,7 +61,7 @@ Namespace IO.Ports
                 Dim n As Integer = sys_read(handle, buf, New IntPtr(buf.Length)).ToInt32()
                 If n > 0 Then
                     SyncLock received
-                        received.Append(Text.Encoding.ASCII.GetString(buf, 0, n))
+                        received.Append(System.Text.Encoding.ASCII.GetString(buf, 0, n))
                     End SyncLock
                     RaiseEvent DataReceived(Me, args)
                 Else

@@ -1,5 +1,3 @@
-Imports frmMain = ComTest.frmMain
-
 Public Class FrmMainTests
 
     Private Shared Function Field(ByVal form As frmMain, ByVal name As String) As Object
@@ -7,9 +5,9 @@ Public Class FrmMainTests
     End Function
 
     ' Starts the board stand-in on com1 in the current folder, with the given readings.
-    Private Shared Function StartDevice(ByVal ParamArray readings As String()) As Diagnostics.Process
+    Private Shared Function StartDevice(ByVal ParamArray readings As String()) As Process
         System.IO.File.WriteAllLines("readings.txt", readings)
-        Dim device = Diagnostics.Process.Start("bash", System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "device") & " readings.txt")
+        Dim device = Process.Start("bash", System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "device") & " readings.txt")
         Assert.True(WaitFor(Function() System.IO.File.Exists("com1")))
         Return device
     End Function
