@@ -54,11 +54,13 @@ Public Class frmMain
             lblRcv.Text = s
             Dim bx As Integer = InStr(s, ",")
             Dim by As Integer = InStr(bx + 1, s, ",")
-            ' Expects "x,y,z" with two commas; each value is centred on 2048 and scaled by 1/16,
-            ' with Y and Z inverted, e.g. 2208 gives cx = 10.
-            cx = (Val(s.Substring(0, bx - 1)) - 2048) / 16
-            cy = (Val(s.Substring(bx, by - bx)) - 2048) / -16
-            cz = (Val(s.Substring(by, s.Length - by)) - 2048) / -16
+            ' Expects "x,y,z" with two commas, else keeps the last tilt; each value is centred on
+            ' 2048 and scaled by 1/16, with Y and Z inverted, e.g. 2208 gives cx = 10.
+            If by > 0 Then
+                cx = (Val(s.Substring(0, bx - 1)) - 2048) / 16
+                cy = (Val(s.Substring(bx, by - bx)) - 2048) / -16
+                cz = (Val(s.Substring(by, s.Length - by)) - 2048) / -16
+            End If
         End If
 
         ' Adds the tilt to the velocity and damps it by 15/16, e.g. uv 0 and cx 16 give 15.

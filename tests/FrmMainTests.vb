@@ -53,7 +53,8 @@ Public Class FrmMainTests
 
     <Fact>
     Public Sub ReadingsMoveTheCharacterTowardTheTiltInsideTheStatusPanel()
-        Dim device = StartDevice(Enumerable.Repeat("4000,100,2048", 9).Concat({"3900,200,2048"}).ToArray())
+        ' The first line is cut short, as when the port opens mid-reading.
+        Dim device = StartDevice({"48,2048"}.Concat(Enumerable.Repeat("4000,100,2048", 9)).Concat({"3900,200,2048"}).ToArray())
         Using form As New frmMain
             Connect(form)
             Assert.True(WaitFor(Function() form.Controls("lblRcv").Text = "3900,200,2048"))
