@@ -33,7 +33,12 @@ Public Class frmMain
             MessageBox.Show("すでに" & SerialPort.PortName & "は接続されています。", "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Exit Sub
         End If
-        SerialPort.Open()
+        Try
+            SerialPort.Open()
+        Catch ex As Exception
+            MessageBox.Show(ex.Message, "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Sub
+        End Try
         ' Start signal for the device, sent right after opening.
         SerialPort.Write("*")
 

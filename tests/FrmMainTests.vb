@@ -78,6 +78,27 @@ Public Class FrmMainTests
     End Sub
 
     <Fact>
+    Public Sub StartOnAPortThatCannotBeOpenedShowsAnErrorAndStaysReady()
+        Dim shown As New List(Of String)
+        Using form As New frmMain, closer As New Timer With {.Interval = 100}
+            ' Closes the error box, which waits for the user.
+            AddHandler closer.Tick, Sub()
+                                        For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f IsNot form).ToList()
+                                            shown.Add(box.Text)
+                                            box.Close()
+                                        Next
+                                    End Sub
+            closer.Start()
+            form.Show()
+            CType(form.Controls("cmbCom"), ComboBox).SelectedItem = "com12"
+            Dim start = CType(form.Controls("btnStart"), Button)
+            start.PerformClick()
+            Assert.Equal({"エラー"}, shown)
+            Assert.True(start.Enabled)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub DisposingTheWindowClosesThePort()
         Dim device = StartDevice("2048,2048,2048")
         Dim form As New frmMain
