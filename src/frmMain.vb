@@ -2,6 +2,7 @@ Public Class frmMain
 
     Private WithEvents SerialPort As New IO.Ports.SerialPort
     Dim rcvBuf As String
+    Dim rcvLock As New Object
     Dim cx, cy, cz As Integer
     Dim ux, uy, uv, uw As Integer
 
@@ -51,10 +52,12 @@ Public Class frmMain
         Dim s As String = ""
         ' Drains every complete CR-terminated line and keeps only the last one; an unterminated
         ' tail stays in rcvBuf for the next tick.
-        While InStr(rcvBuf, vbCr) > 0
-            s = rcvBuf.Substring(0, InStr(rcvBuf, vbCr) - 1)
-            rcvBuf = rcvBuf.Substring(InStr(rcvBuf, vbCr))
-        End While
+        SyncLock rcvLock
+            While InStr(rcvBuf, vbCr) > 0
+                s = rcvBuf.Substring(0, InStr(rcvBuf, vbCr) - 1)
+                rcvBuf = rcvBuf.Substring(InStr(rcvBuf, vbCr))
+            End While
+        End SyncLock
         If s <> "" Then
             lblRcv.Text = s
             Dim bx As Integer = InStr(s, ",")
@@ -104,6 +107,7 @@ Public Class frmMain
         g.DrawLine(Pens.Green, 0, oy, 0, oy + cz)
         g.DrawLine(Pens.Black, ox, oy, ox + cx, oy + cy)
         g.DrawImage(picChara.Image, ux - (picChara.Width >> 1), uy - (picChara.Height >> 1))
+        g.Dispose()
     End Sub
 
     Private Sub SerialPort_DataReceived(ByVal sender As Object, _
@@ -112,10 +116,12 @@ Public Class frmMain
         Try
             mes = SerialPort.ReadExisting()
         Catch ex As Exception
-            mes = ex.Message
+            Exit Sub
         End Try
 
-        rcvBuf &= mes
+        SyncLock rcvLock
+            rcvBuf &= mes
+        End SyncLock
     End Sub
 
 End Class
