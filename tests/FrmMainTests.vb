@@ -21,9 +21,9 @@ Public Class FrmMainTests
         Return condition()
     End Function
 
-    Private Shared Function Connect(ByVal form As frmMain) As Button
+    Private Shared Function Connect(ByVal form As frmMain, Optional ByVal port As String = "com1") As Button
         form.Show()
-        CType(form.Controls("cmbCom"), ComboBox).SelectedItem = "com1"
+        CType(form.Controls("cmbCom"), ComboBox).SelectedItem = port
         Dim start = CType(form.Controls("btnStart"), Button)
         start.PerformClick()
         Return start
@@ -89,10 +89,7 @@ Public Class FrmMainTests
                                         Next
                                     End Sub
             closer.Start()
-            form.Show()
-            CType(form.Controls("cmbCom"), ComboBox).SelectedItem = "com12"
-            Dim start = CType(form.Controls("btnStart"), Button)
-            start.PerformClick()
+            Dim start = Connect(form, "com12")
             Assert.Equal({"エラー"}, shown)
             Assert.True(start.Enabled)
         End Using
